@@ -55,7 +55,7 @@ L1:
         Dim lfFileSystem As ClsScripting
         Dim bHostFound As Boolean
         On Error GoTo NoSuchFile
-        Dim sbFile As New Text.StringBuilder
+        Dim sbFile As New System.Text.StringBuilder
         Cursor.Current = Cursors.WaitCursor
         'Open file
 
@@ -1878,7 +1878,7 @@ L0:
     ''' <summary>
     ''' Lines are cut after the word that takes them past 70 characters, so a line can be longer
     ''' than 70. A tail under 8 characters is joined to the previous line by removing its
-    ''' two-character NewLine. Callers must pass text long enough to produce at least one full line,
+    ''' NewLine. Callers must pass text long enough to produce at least one full line,
     ''' or the Substring fails; SetHelpText only passes text over 75 characters.
     ''' </summary>
     Public Shared Function SplitToolTip(strOrig As String) As String
@@ -1904,7 +1904,7 @@ L0:
         Next
 
         If strTmp.Length < 8 Then
-            strNew = strNew.Substring(0, strNew.Length - 2)
+            strNew = strNew.Substring(0, strNew.Length - ch_NewLine.Length)
         End If
 
         SplitToolTip = strNew & strTmp
@@ -1938,7 +1938,7 @@ L0:
     ''' characters.
     ''' </summary>
     Private Shared Function ByteArrayToString(arrInput() As Byte) As String
-        Dim sb As New Text.StringBuilder(arrInput.Length * 2)
+        Dim sb As New System.Text.StringBuilder(arrInput.Length * 2)
         For i As Integer = 0 To arrInput.Length - 1
             sb.Append(arrInput(i).ToString("X2"))
         Next

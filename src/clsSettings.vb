@@ -1100,8 +1100,6 @@ Imports Microsoft.VisualBasic.Compatibility.VB6
         mbDebugMode = loadSetting("Debug", DEFAULT_DEBUG_MODE)
 
         mbPickUpWorkTables = loadSetting("PickUpWorkTables", DEFAULT_PICK_UP_WORK_TABLES)
-        ' Save writes "Immediate calculations". Registry value names are not case sensitive, so
-        ' both spellings address the same value.
         mbImmediateCalculations = loadSetting("Immediate Calculations", DEFAULT_IMMEDIATE_CALCULATIONS)
         mbDebugSkipSynchDetails = loadSetting("DebugSkipSynchDetails", DEFAULT_IMMEDIATE_CALCULATIONS)
         mbHideCashFlowMilkProdScreen = loadSetting("HideCashFlowMilkProdScreen", DEFAULT_HideCashFlowMilkProdScreen)
@@ -1236,7 +1234,7 @@ LoadError:
         storeSetting("Debug", mbDebugMode.ToString)
 
         storeSetting("PickUpWorkTables", mbPickUpWorkTables.ToString)
-        storeSetting("Immediate calculations", mbImmediateCalculations.ToString)
+        storeSetting("Immediate Calculations", mbImmediateCalculations.ToString)
         storeSetting("DebugSkipSynchDetails", mbDebugSkipSynchDetails.ToString)
 
         storeSetting("Calculation Depth", miCalculationDepth.ToString)
