@@ -7,7 +7,7 @@ Public Class TranslationHelper
     Public Shared ReadOnly Translations As New Dictionary(Of String, String)
 
     ''' <summary>
-    ''' Empties the translations so they are read again for the static data just loaded.
+    ''' Empties the translations; LoadStaticData calls it each time the static data is loaded.
     ''' </summary>
     Public Shared Sub ClearTranslations()
         Translations.Clear()
