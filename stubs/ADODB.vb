@@ -138,14 +138,8 @@ Namespace ADOR
         ''' anything else runs Source as SQL text.
         ''' </summary>
         Public Sub Open(Source As String, ActiveConnection As ADODB.Connection, Optional CursorType As Integer = -1, Optional LockType As Integer = -1, Optional Options As Integer = -1)
-            Select Case Options
-                Case ADODB.CommandTypeEnum.adCmdTable
-                    Load(ActiveConnection.Query("SELECT * FROM " & Source, False), ActiveConnection)
-                Case ADODB.CommandTypeEnum.adCmdStoredProc
-                    Load(ActiveConnection.Query(Source, True), ActiveConnection)
-                Case Else
-                    Load(ActiveConnection.Query(Source, False), ActiveConnection)
-            End Select
+            Dim sql As String = If(Options = ADODB.CommandTypeEnum.adCmdTable, "SELECT * FROM " & Source, Source)
+            Load(ActiveConnection.Query(sql, Options = ADODB.CommandTypeEnum.adCmdStoredProc), ActiveConnection)
         End Sub
 
         Friend Sub Load(table As DataTable, connection As ADODB.Connection)
