@@ -190,7 +190,7 @@ Imports Microsoft.VisualBasic.Compatibility.VB6
     ''' <summary>
     ''' Default database name
     ''' </summary>
-    Private Const DEFAULT_DATABASE0 As String = "Database\BrisaLin.mdb"
+    Private Const DEFAULT_DATABASE0 As String = "\Database\BrisaLin.mdb"
     ''' <summary>
     ''' Default database name
     ''' </summary>

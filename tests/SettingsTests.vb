@@ -59,6 +59,7 @@ Public Class SettingsTests
             Assert.Equal(4, .YearStart)
             Assert.Equal("AppUser", .UserID)
             Assert.Equal("DoNotUse", .Password)
+            Assert.Equal(My.Application.Info.DirectoryPath & "\Database\BrisaLin.mdb", .Database)
             Assert.Equal(My.Application.Info.DirectoryPath & "\Database\BrisaLinImport.xls", .ImportPath)
             Assert.False(.FinalReturnMonth(12))
         End With
