@@ -1119,8 +1119,8 @@ Imports Microsoft.VisualBasic.Compatibility.VB6
         mlSecondRowTabActiveColour = loadSetting("Second Row Tab Active Colour", DEFAULT_SECOND_ROW_TAB_ACTIVE_COLOUR)
         mlSecondRowTabInactiveColour = loadSetting("Second Row Tab Inactive Colour", DEFAULT_SECOND_ROW_TAB_INACTIVE_COLOUR)
 
-        mlSideRowTabActiveColour = DEFAULT_SIDE_ROW_TAB_ACTIVE_COLOUR
-        mlSideRowTabInactiveColour = DEFAULT_SIDE_ROW_TAB_INACTIVE_COLOUR
+        mlSideRowTabActiveColour = loadSetting("Side Row Tab Active Colour", DEFAULT_SIDE_ROW_TAB_ACTIVE_COLOUR)
+        mlSideRowTabInactiveColour = loadSetting("Side Row Tab Inactive Colour", DEFAULT_SIDE_ROW_TAB_INACTIVE_COLOUR)
 
         ' ToOle turns Color.Black into the OLE colour integer 0, which becomes the default when
         ' nothing is stored. Colours throughout this class are held as OLE integers, not as Color
@@ -1129,7 +1129,11 @@ Imports Microsoft.VisualBasic.Compatibility.VB6
         mlPhysicalColour = loadSetting("Physical Colour", DEFAULT_Physical_COLOUR)
 
         mbBrisaLinSpecialImport = loadSetting("BrisaLin Special Import", DEFAULT_REDSKYSPECIALIMPORT)
-        mlDatabaseType = EDatabaseType.DTAccess
+        If loadSetting("DatabaseType", DEFAULT_DATABASE_TYPE) = "SQLServer" Then
+            mlDatabaseType = EDatabaseType.DTSQLServer
+        Else
+            mlDatabaseType = EDatabaseType.DTAccess
+        End If
         msDatabase = loadSetting("Database", My.Application.Info.DirectoryPath & DEFAULT_DATABASE0)
 
         msServer = loadSetting("Server", DEFAULT_SERVER1)
@@ -1137,7 +1141,7 @@ Imports Microsoft.VisualBasic.Compatibility.VB6
         msUserID = loadSetting("UserID", DEFAULT_USERID0)
 
         Dim oEncrypt As New ClsEncrypt : With oEncrypt
-            msPassword = .DecryptData(DEFAULT_PASSWORD0, "<encryption-key>", True)
+            msPassword = .DecryptData(loadSetting("Password", DEFAULT_PASSWORD0), "<encryption-key>", True)
 
             msAccessPassword = .DecryptData(DEFAULT_AccessPassword1, "<encryption-key>", True)
 

@@ -22,6 +22,7 @@ Public Class SettingsTests
             .TopmostTabHeight = 480
             .Locality = "UK"
             .Server = "127.0.0.1"
+            .DatabaseType = ClsSettings.EDatabaseType.DTSQLServer
             .OpeningBalance = 2.5
             .FinalReturnMonth(3) = True
             .FundsReceived = ClsSettings.EMonthsLater.M3MonthsLater
@@ -38,6 +39,7 @@ Public Class SettingsTests
             Assert.Equal(480, .TopmostTabHeight)
             Assert.Equal("UK", .Locality)
             Assert.Equal("127.0.0.1", .Server)
+            Assert.Equal(ClsSettings.EDatabaseType.DTSQLServer, .DatabaseType)
             Assert.Equal(2.5, .OpeningBalance)
             Assert.True(.FinalReturnMonth(3))
             Assert.False(.FinalReturnMonth(4))
