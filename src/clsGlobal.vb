@@ -48,8 +48,8 @@ L1:
 
     ''' <summary>
     ''' The hosts file is searched under the system folder, then the Windows folder, then its I386
-    ''' folder. The marker line is appended when absent. Errors are logged and execution resumes at
-    ''' the next statement.
+    ''' folder. The marker line is appended when absent. Returns True when the file holds the line,
+    ''' found or appended. Errors are logged and execution resumes at the next statement.
     ''' </summary>
     Public Shared Function CheckHostsFileOk() As Boolean
         Dim lfFileSystem As ClsScripting
@@ -102,12 +102,15 @@ L1:
                 .WriteString(Environment.NewLine & "203.0.113.65     BRISALIN")
                 If .LastError > "" Then
                     MessageBox.Show(.LastError, ProductName)
+                Else
+                    bHostFound = True
                 End If
                 .CloseStream()
             End With
             lfFileSystem2 = Nothing
 
         End If
+        CheckHostsFileOk = bHostFound
 L0:
         Cursor.Current = Cursors.Default
         Exit Function
@@ -237,10 +240,10 @@ L1:
     Public Shared ReadOnly Property ConstFMT_Currency3 As String = "{0:$ #,###,##0.000;($ #,###,##0.000)}"
     Public Shared ReadOnly Property ConstFMT_Currency4 As String = "{0:$ #,###,##0.0000;($ #,###,##0.0000)}"
     Public Shared ReadOnly Property ConstFMT_Accounting0 As String = "{0:$ #,###,##0;($ #,###,##0)}"
-    Public Shared ReadOnly Property ConstFMT_Accounting1 As String = "{0:$ #,###,##0;($ #,###,##0)}"
-    Public Shared ReadOnly Property ConstFMT_Accounting2 As String = "{0:$ #,###,##0;($ #,###,##0)}"
-    Public Shared ReadOnly Property ConstFMT_Accounting3 As String = "{0:$ #,###,##0;($ #,###,##0)}"
-    Public Shared ReadOnly Property ConstFMT_Accounting4 As String = "{0:$ #,###,##0;($ #,###,##0)}"
+    Public Shared ReadOnly Property ConstFMT_Accounting1 As String = "{0:$ #,###,##0.0;($ #,###,##0.0)}"
+    Public Shared ReadOnly Property ConstFMT_Accounting2 As String = "{0:$ #,###,##0.00;($ #,###,##0.00)}"
+    Public Shared ReadOnly Property ConstFMT_Accounting3 As String = "{0:$ #,###,##0.000;($ #,###,##0.000)}"
+    Public Shared ReadOnly Property ConstFMT_Accounting4 As String = "{0:$ #,###,##0.0000;($ #,###,##0.0000)}"
     Public Shared ReadOnly Property ConstFMT_Dollars As String = "{0:$ #,###,##0;($ #,###,##0)}"
     Public Shared ReadOnly Property ConstFMT_Cents As String = "{0:#0.0 ¢; (#0.0 ¢)}"
     Public Shared ReadOnly Property ConstFMT_Percent As String = "{0:0.0 %}"
@@ -400,10 +403,12 @@ L1:
         End Select
 
         sReturn = sFormattedData
-L33:
+L0:
         Return sReturn
+L33:
         Cursor.Current = Cursors.Default
         RecordError("clsGlobal: getFormattedData " & vbCrLf & Err.Source & vbCrLf & Err.Description, vbCritical)
+        GoTo L0
         Resume Next
 
 
@@ -996,7 +1001,7 @@ L0:
                         ' the first row. A tag with no matching row leaves the control's tooltip
                         ' unchanged.
                         mrsHelpText.MoveFirst()
-                        mrsHelpText.Find("Description='" & oControl.Tag & "'")
+                        mrsHelpText.Find("Description='" & BuildSQLString(oControl.Tag) & "'")
                         If Not mrsHelpText.EOF Then
                             strHelpTxt = mrsHelpText.Fields(C_RSFldHelpTxt).Value & ""
                             If Not strHelpTxt = Nothing Then
@@ -1047,7 +1052,7 @@ L0:
                     'UPGRADE_WARNING: Couldn't resolve default property of object oControl.Tag. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D"'
                     If oControl.Tag > "" Then
                         mrsHelpText.MoveFirst()
-                        mrsHelpText.Find("Description='" & oControl.Tag & "'")
+                        mrsHelpText.Find("Description='" & BuildSQLString(oControl.Tag) & "'")
                         If Not mrsHelpText.EOF Then
                             strHelpTxt = mrsHelpText.Fields(C_RSFldHelpTxt).Value & ""
                             If Not strHelpTxt = Nothing Then
@@ -1076,6 +1081,7 @@ L0:
     Public Shared Sub LoadGrid(ByRef vsflexgrid1 As C1FlexGridClassic, Optional sIndex As String = "", Optional filename As String = "")
 
         Dim strCurPath As Cursor
+        Dim xmlr As XmlTextReader = Nothing
 
         On Error GoTo L1
 
@@ -1085,7 +1091,7 @@ L0:
         If filename = "" Then filename = GetAppDataPath() & "Grids\Grid_" & vsflexgrid1.Name & sIndex & ".xml"
 
         If Dir(filename) > "" Then
-            Dim xmlr As New XmlTextReader(filename)
+            xmlr = New XmlTextReader(filename)
             xmlr.XmlResolver = Nothing
 
             ' These two reads pass the XML declaration and the opening grid element. Each later
@@ -1116,6 +1122,7 @@ L0:
         Exit Sub
 L1:
         Cursor.Current = Cursors.Default
+        If xmlr IsNot Nothing Then xmlr.Close()
         RecordError("clsGlobal: Loadgrid " & vbCrLf & Err.Source & vbCrLf & Err.Description, vbCritical)
         GoTo L0
         Resume Next
@@ -1647,10 +1654,12 @@ L0:
             dtGetServerTime = dtGetServerTime.AddSeconds(slClientDateAdjustment)
 
             sgetServerTime = dtGetServerTime.ToString("dd-MMM-yyyy HH:mm:ss")
-L0:
+L1:
             Return sgetServerTime
+L0:
             Cursor.Current = Cursors.Default
             RecordError("clsGlobal: GetServerTime " & vbCrLf & Err.Description, vbCritical)
+            GoTo L1
             Resume Next
         End Get
     End Property

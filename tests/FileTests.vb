@@ -29,8 +29,8 @@ Public Class FileTests
         Directory.CreateDirectory("/Drivers/etc")
         Try
             File.WriteAllText("/Drivers/etc/hosts", "127.0.0.1 localhost")
-            ClsGlobal.CheckHostsFileOk()
-            ClsGlobal.CheckHostsFileOk()
+            Assert.True(ClsGlobal.CheckHostsFileOk())
+            Assert.True(ClsGlobal.CheckHostsFileOk())
             Assert.Equal("127.0.0.1 localhost" & Environment.NewLine & "203.0.113.65     BRISALIN", File.ReadAllText("/Drivers/etc/hosts"))
         Finally
             If bMadeFolder Then Directory.Delete("/Drivers", True) Else File.Delete("/Drivers/etc/hosts")
