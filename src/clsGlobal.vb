@@ -1198,8 +1198,7 @@ L3:
 
         'Load any variable static nonlocality specific data here (not callisto, pricing or trend)
         Dim rs As New ADODB.Recordset
-        ' 2 and 1 are adOpenDynamic and adLockReadOnly.
-        rs.Open("Select * From Settings", ADOGlobalConn, 2, 1)
+        rs.Open("Select * From Settings", ADOGlobalConn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
         If Not rs.EOF Then
 
@@ -1353,8 +1352,7 @@ L1:
 
         'Up to year field values for the year currently selected
         mRsDynamicFieldYear = New ADODB.Recordset
-        ' The final 1 is adCmdText.
-        mRsDynamicFieldYear.Open("Select * From DynamicFieldYEAR Where YearId=" & iYearId, mobjADOGlobalConn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic, 1)
+        mRsDynamicFieldYear.Open("Select * From DynamicFieldYEAR Where YearId=" & iYearId, mobjADOGlobalConn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic, ADODB.CommandTypeEnum.adCmdText)
         ' The ADO Optimize property builds a local index on this field to speed Find and Filter.
         mRsDynamicFieldYear.Fields("DynamicFieldID").Properties("Optimize").Value = True
 
@@ -1362,7 +1360,7 @@ L1:
         mRsDynamicFieldMonth.Open("Select dfym.* " &
             "From DynamicFieldYEARMonth dfym " &
             "Inner Join DynamicFieldYEAR_MONTH_GETValuesBYYEAR on dfym.ID = DynamicFieldYEAR_MONTH_GETValuesBYYEAR.ID " &
-            "Where YearId=" & iYearId, mobjADOGlobalConn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic, 1)
+            "Where YearId=" & iYearId, mobjADOGlobalConn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockBatchOptimistic, ADODB.CommandTypeEnum.adCmdText)
         mRsDynamicFieldMonth.Fields("DynamicFieldYearID").Properties("Optimize").Value = True
         Exit Sub
 L0:
@@ -1413,16 +1411,15 @@ L0:
                 End If
                 While Not .EOF
                     If sTokenedStr.IndexOf(.Fields("Token").Value) >= 0 Then
-                        ' 4 and 6 are the EstStockType values estOther and estOther2. Any other
-                        ' stock type, including the 0 passed by the three-argument overload, never
-                        ' applies these rows. A row applies only when its locale equals the
-                        ' matching name or is "Default".
-                        If (iStockTypeId = 4 _
+                        ' Any stock type other than estOther and estOther2, including the 0 passed by
+                        ' the three-argument overload, never applies these rows. A row applies only
+                        ' when its locale equals the matching name or is "Default".
+                        If (iStockTypeId = EstStockType.estOther _
                             And Not .Fields("IsOther2").Value) Then
                             If .Fields("Locale").Value = msOtherName Or .Fields("Locale").Value = "Default" Then
                                 sTokenedStr = sTokenedStr.Replace(.Fields("Token").Value, .Fields("TextToSubstitute").Value)
                             End If
-                        ElseIf (iStockTypeId = 6 _
+                        ElseIf (iStockTypeId = EstStockType.estOther2 _
                             And .Fields("IsOther2").Value) Then
                             If .Fields("Locale").Value = msOther2Name Or .Fields("Locale").Value = "Default" Then
                                 sTokenedStr = sTokenedStr.Replace(.Fields("Token").Value, .Fields("TextToSubstitute").Value)
