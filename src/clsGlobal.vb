@@ -1680,7 +1680,7 @@ L0:
             If mrsHelpText.EOF Then
                 msColumnSizingToolTip = ""
             Else
-                msColumnSizingToolTip = mrsHelpText.Fields(CStr(C_RSFldHelpTxt)).Value & ""
+                msColumnSizingToolTip = mrsHelpText.Fields(C_RSFldHelpTxt).Value & ""
             End If
         End If
 

@@ -1160,7 +1160,7 @@ Imports Microsoft.VisualBasic.Compatibility.VB6
 
         ' A missing key yields twelve False entries from the default string.
         sTemp = loadSetting("FinalReturnMonths", DEFAULT_FINAL_RETURN_MONTHS)
-        listOfValues = sTemp.Split(CChar(","))
+        listOfValues = sTemp.Split(","c)
         For I As Integer = 1 To 12
             ' Split always returns at least one element. If the stored value has fewer than twelve
             ' entries, only the leading months are filled and the rest become False; entries past
