@@ -332,7 +332,6 @@ L1:
     ''' </summary>
     Public Function GetFormattedData(sValue As String, sDataType As String) As String
 
-        Dim sReturn As String = String.Empty
         On Error GoTo L33
         Dim sFormattedData = ""
         Dim iTypeLength As Integer = sDataType.Length
@@ -402,9 +401,8 @@ L1:
                 sFormattedData = sValue
         End Select
 
-        sReturn = sFormattedData
 L0:
-        Return sReturn
+        Return sFormattedData
 L33:
         Cursor.Current = Cursors.Default
         RecordError("clsGlobal: getFormattedData " & vbCrLf & Err.Source & vbCrLf & Err.Description, vbCritical)
@@ -1521,8 +1519,6 @@ L0:
     Public Shared Function GetAppDataPath(sProfile As String) As String
         Dim sAppDataPath As String
         On Error GoTo L0
-
-        GetAppDataPath = sAppDataPath
 
         'Added tp make the file global to look in the program data folder instead of indivdual user app data folder.
         'Also if a higher level drectory is lost, the the sub-directory will be looked for.

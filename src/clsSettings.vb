@@ -1307,7 +1307,6 @@ LoadError:
         ' The comma goes before every entry except the first. For example, when only month 2 is
         ' set the result is
         ' "False,True,False,False,False,False,False,False,False,False,False,False".
-        sListOfValues = New StringBuilder("")
         For i As Integer = 1 To 12
             If sListOfValues.ToString <> "" Then
                 sListOfValues.Append(",")
