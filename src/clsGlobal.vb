@@ -126,32 +126,32 @@ NoSuchFile:
     ''' </summary>
     Public Shared ReadOnly Property GetSystemDirectory As String
         Get
-            Dim appData As String =
+            Dim sSystemDirectory As String =
                Environment.GetFolderPath(Environment.SpecialFolder.System)
-            If appData.Length > 0 Then
-                If Not appData.EndsWith("\") Then
-                    appData = appData & "\"
+            If sSystemDirectory.Length > 0 Then
+                If Not sSystemDirectory.EndsWith("\") Then
+                    sSystemDirectory = sSystemDirectory & "\"
                 End If
             Else
-                appData = "\"
+                sSystemDirectory = "\"
             End If
-            Return appData
+            Return sSystemDirectory
         End Get
     End Property
 
     Public Shared ReadOnly Property GetWindowsDirectory As String
         Get
             ' Reads the machine-level variable, not the current process's environment.
-            Dim appData As String =
+            Dim sWindowsDirectory As String =
             Environment.GetEnvironmentVariable("windir", EnvironmentVariableTarget.Machine)
-            If appData.Length > 0 Then
-                If Not appData.EndsWith("\") Then
-                    appData = appData & "\"
+            If sWindowsDirectory.Length > 0 Then
+                If Not sWindowsDirectory.EndsWith("\") Then
+                    sWindowsDirectory = sWindowsDirectory & "\"
                 End If
             Else
-                appData = "\"
+                sWindowsDirectory = "\"
             End If
-            Return appData
+            Return sWindowsDirectory
         End Get
     End Property
 
@@ -171,9 +171,9 @@ NoSuchFile:
     Public Function GetPicture(ByRef sCaption As String) As Image
         On Error GoTo L1
         Dim sImageFile As String = ""
-        Dim lsCurDir As Cursor
+        Dim oCursor As Cursor
 
-        lsCurDir = Cursor.Current()
+        oCursor = Cursor.Current()
 
         GetPicture = Nothing
 
@@ -210,7 +210,7 @@ NoSuchFile:
 
         End If
 L0:
-        Cursor.Current = lsCurDir
+        Cursor.Current = oCursor
 
         Exit Function
 L1:
@@ -469,7 +469,7 @@ L33:
     ''' minus.
     ''' </summary>
     Public Shared Function NumericKey(keyascii As Keys) As Keys
-        Dim bReturn As Keys = Keys.None
+        Dim eReturn As Keys = Keys.None
         On Error GoTo L1
         Select Case keyascii
             Case Keys.D0 To Keys.D9, Keys.Delete, Keys.Back,
@@ -481,11 +481,11 @@ L33:
                 'Ignore ALL other key pressed events
                 keyascii = Nothing
         End Select
-        bReturn = keyascii
+        eReturn = keyascii
 
 L0:
         Cursor.Current = Cursors.Default
-        Return bReturn
+        Return eReturn
 L1:
         Cursor.Current = Cursors.Default
         RecordError("clsGlobal: NumericKey " & vbCrLf & Err.Source & vbCrLf & Err.Description, vbCritical)
@@ -1078,13 +1078,13 @@ L0:
 
     Public Shared Sub LoadGrid(ByRef vsflexgrid1 As C1FlexGridClassic, Optional sIndex As String = "", Optional filename As String = "")
 
-        Dim strCurPath As Cursor
+        Dim oCursor As Cursor
         Dim xmlr As XmlTextReader = Nothing
 
         On Error GoTo L1
 
 
-        strCurPath = Cursor.Current
+        oCursor = Cursor.Current
 
         If filename = "" Then filename = GetAppDataPath() & "Grids\Grid_" & vsflexgrid1.Name & sIndex & ".xml"
 
@@ -1116,7 +1116,7 @@ L0:
             xmlr.Close()
         End If
 L0:
-        Cursor.Current = strCurPath
+        Cursor.Current = oCursor
         Exit Sub
 L1:
         Cursor.Current = Cursors.Default
